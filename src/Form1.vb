@@ -130,8 +130,7 @@ Public Class Form1
             sName = ""
             ' For this row build a string of each column.
             For nColumn = nStartColumn To nEndColumn
-                ' Each column is prefixed by five spaces, so values "a" and "b" give "     a
-                ' b".
+                ' Each column is prefixed by five spaces, so values "a" and "b" give "     a     b".
                 sName = sName & "     " & avarTable(nRow, nColumn)
             Next
             ' Add the string to the list box
