@@ -21,7 +21,7 @@ Public Class Form1
     ' If multiple requests are made at the same time
     ' (which can happen when the call takes longer than the timer interval)
     ' the operation will crash so not let this event be double-entered.
-    Private m_nEntered As Boolean
+    Private m_bEntered As Boolean
 
     Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Populate the combo box with some
@@ -41,7 +41,7 @@ Public Class Form1
         ' With ten items, Count - 4 is index 6, which selects "TCP Connect Table Info".
         Combo1.SelectedIndex = Combo1.Items.Count - 4
 
-        m_nEntered = False
+        m_bEntered = False
     End Sub
 
     Private Sub Start_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Start.Click
@@ -74,9 +74,9 @@ Public Class Form1
         avarTable = Nothing
         If (Combo1.SelectedItem Is Nothing) Then Exit Sub
         ' Every exit after the flag is set must clear it again, or all later requests are skipped.
-        If (m_nEntered) Then Exit Sub
+        If (m_bEntered) Then Exit Sub
         ' Note that this procedure was entered
-        m_nEntered = True
+        m_bEntered = True
         ' Do something based on the selected combo item
         nTaskRequest = CType(Combo1.SelectedItem, ComboItem).ID
 
@@ -112,7 +112,7 @@ Public Class Form1
             ' Note not an error, but simply an empty returned data.
             ' In this particular simply don't display an empty window.
             ' Note that this method was exited to avoid recursion.
-            m_nEntered = False
+            m_bEntered = False
             Exit Sub
         End If
 
@@ -138,7 +138,7 @@ Public Class Form1
         Next
 
         ' Note that this method was exited to avoid recursion.
-        m_nEntered = False
+        m_bEntered = False
     End Sub
 
     ''' <summary>
